@@ -46,13 +46,19 @@ Public Class Form1
         ButtonMinusMinus.Text = "-" & LargeChange & "°"
         TrackBar1.LargeChange = LargeChange
         CheckRegistration()
+        ' A check that ends the program disposes the form; nothing after it may run.
+        If IsDisposed Then Exit Sub
+        ' Compares the servo angles from the registry, so it runs before InitializeTrackbar
+        ' mirrors the limits.
+        PlausibilityChecks()
+        If IsDisposed Then Exit Sub
         ' Sets the slider range, which must be in place before initServo assigns TrackBar1.Value.
         InitializeTrackbar()
         CheckGUIPosition()
-        PlausibilityChecks()
         ' The licence and settings checks come before the port is opened, so a rejected start
         ' never opens the controller link.
         SerialConnect()
+        If IsDisposed Then Exit Sub
         initServo()
     End Sub
 
@@ -238,8 +244,9 @@ Public Class Form1
 
     Public Sub InitializeTrackbar(Optional ByVal InvertedRotation As Boolean = False)
         If InvertRotationDirection.ToUpper = "TRUE" Then
+            Dim ServoMinimum As Integer = MinServoValue
             MinServoValue = 180 - MaxServoValue
-            MaxServoValue = 180 - MinServoValue
+            MaxServoValue = 180 - ServoMinimum
         End If
 
         TrackBar1.Minimum = MinServoValue
@@ -263,10 +270,10 @@ Public Class Form1
         ' KeyPreview lets the form see keys first. Marking them handled stops the TrackBar from
         ' also moving, so each key moves the servo once through the handlers below.
         e.Handled = True
-        If e.KeyCode = Keys.Up Then
+        If e.KeyCode = Keys.Up Or e.KeyCode = Keys.Right Then
             ButtonPlus_Click()
         End If
-        If e.KeyCode = Keys.Down Then
+        If e.KeyCode = Keys.Down Or e.KeyCode = Keys.Left Then
             ButtonMinus_Click()
         End If
         If e.KeyCode = Keys.PageUp Then
@@ -384,8 +391,9 @@ Public Class Form1
 
     Private Sub Form1_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         If REG_GetValue("PelraZo\BeamDiam", "StoreLastPosition").ToUpper = "TRUE" Then
-            ' The saved position becomes StartServoValue on the next start.
-            REG_WriteKey(BeamDiamDirName, "StartServoValue", TargetPosition)
+            ' The servo angle becomes StartServoValue on the next start, where initServo mirrors
+            ' it again for the slider.
+            REG_WriteKey(BeamDiamDirName, "StartServoValue", If(InvertRotationDirection.ToUpper = "TRUE", 180 - TargetPosition, TargetPosition))
         End If
         ' "V" is the last command sent before the port is closed.
         SerialPort.Write("V")
