@@ -110,10 +110,6 @@ Module Harness
     End Function
 
     Public Function Field(Target As Object, Name As String) As Object
-        Dim Type As Type = Target.GetType()
-        While Type.GetField(Name, BindingFlags.Instance Or BindingFlags.NonPublic) Is Nothing
-            Type = Type.BaseType
-        End While
-        Return Type.GetField(Name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Target)
+        Return Target.GetType().GetField(Name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Target)
     End Function
 End Module
