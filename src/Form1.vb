@@ -35,7 +35,7 @@ Public Class Form1
         REG_GetAllValues()
         ' Initialize checkbox if last position is to be stored
         Dim StoreLastPosition As String = REG_GetValue(BeamDiamDirName, "StoreLastPosition")
-        If StoreLastPosition.ToUpper = "TRUE" Then
+        If StoreLastPosition?.ToUpper = "TRUE" Then
             ' Setting Checked raises CheckBox1_CheckedChanged, which writes the same value back to
             ' the registry.
             CheckBox1.Checked = True
@@ -116,11 +116,11 @@ Public Class Form1
                 Application.Exit()
             ElseIf StartServoValue > MaxServoValue Then
                 MsgBox("StartServoValue has to be smaller than MaxServoValue" & vbNewLine & "Program will close", MsgBoxStyle.Information, AppTitle)
-                StartServoValue = (MaxServoValue - MinServoValue) / 2
+                StartServoValue = (MaxServoValue + MinServoValue) / 2
                 Application.Exit()
             ElseIf StartServoValue < MinServoValue Then
                 MsgBox("StartServoValue has to be greater than MinServoValue" & vbNewLine & "Program will close", MsgBoxStyle.Information, AppTitle)
-                StartServoValue = (MaxServoValue - MinServoValue) / 2
+                StartServoValue = (MaxServoValue + MinServoValue) / 2
                 Application.Exit()
             ElseIf Not InvertRotationDirection.ToUpper = "TRUE" And Not InvertRotationDirection.ToUpper = "FALSE" Then
                 MsgBox("InvertRotationDirection has to be either 'True' or 'False'" & vbNewLine & "Program will close", MsgBoxStyle.Information, AppTitle)
@@ -390,13 +390,20 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        ' A start that ended before the port opened has moved nothing: no position to store and no
+        ' port to close.
+        If Not SerialPort.IsOpen Then Exit Sub
         If REG_GetValue("PelraZo\BeamDiam", "StoreLastPosition").ToUpper = "TRUE" Then
             ' The servo angle becomes StartServoValue on the next start, where initServo mirrors
             ' it again for the slider.
             REG_WriteKey(BeamDiamDirName, "StartServoValue", If(InvertRotationDirection.ToUpper = "TRUE", 180 - TargetPosition, TargetPosition))
         End If
-        ' "V" is the last command sent before the port is closed.
-        SerialPort.Write("V")
+        Try
+            ' "V" is the last command sent before the port is closed.
+            SerialPort.Write("V")
+        Catch ex As Exception
+            ' The link to the controller is lost; the port is closed all the same.
+        End Try
         SerialPort.Close()
     End Sub
     Private Sub Button1_Click_2(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -71,13 +71,16 @@ Module RegistryHandling
         Try
             If key Is Nothing Then
                 MsgBox(DirName & " Not Found")
+                ' A missing subkey reads as a missing value.
+                Return Nothing
             End If
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
         ' The value comes back as Object and is returned as String through implicit late
         ' conversion, since Option Strict is not on here.
-        Return key.GetValue(name)
+        REG_GetValue = key.GetValue(name)
+        key.Close()
     End Function
 
     Public Sub REG_WriteKey(ByVal DirName As String, ByVal KeyName As String, ByVal KeyValue As String)
@@ -87,6 +90,7 @@ Module RegistryHandling
         key = Registry.CurrentUser.CreateSubKey(DirName)
         ' Write the Key
         key.SetValue(KeyName, KeyValue)
+        key.Close()
     End Sub
 
     Public Sub REG_DelKey(ByVal DirName As String)

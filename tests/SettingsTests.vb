@@ -37,6 +37,12 @@ Public Class SettingsTests
                         Assert.Equal({"90s", "100s", "V"}, {NextCommand(), NextCommand(), NextCommand()})
                         Assert.Equal("100", REG_GetValue(BeamDiamDirName, "StartServoValue"))
                         Assert.False(CType(Field(Form, "SerialPort"), IO.Ports.SerialPort).IsOpen)
+                        Form = Start()
+                        Form.ButtonPlus.PerformClick()
+                        StartController(Present:=False)     ' the controller is unplugged
+                        Form.Close()
+                        Assert.Equal("101", REG_GetValue(BeamDiamDirName, "StartServoValue"))
+                        Assert.False(CType(Field(Form, "SerialPort"), IO.Ports.SerialPort).IsOpen)
                     End Sub)
     End Sub
 
@@ -68,7 +74,7 @@ Public Class SettingsTests
         REG_WriteKey("PelraZo\Test", "Name", "Value")
         Assert.Equal("Value", REG_GetValue("PelraZo\Test", "Name"))
         REG_DelKey("PelraZo\Test")
-        OnOwnThread(Sub() Assert.Throws(Of NullReferenceException)(Function() REG_GetValue("PelraZo\Test", "Name")))
+        OnOwnThread(Sub() Assert.Null(REG_GetValue("PelraZo\Test", "Name")))
         Assert.Equal({"PelraZo\Test Not Found"}, Messages)
     End Sub
 End Class

@@ -32,6 +32,18 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Sub WithoutSettingsTheStartEndsAtTheLicenceCheck()
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(RegistryRoot, False)
+        OnOwnThread(Sub()
+                        Dim Form As New Form1
+                        Form.Show()
+                        Assert.Equal("PelraZo\BeamDiam Not Found", Messages(0))
+                        Assert.StartsWith("This application will terminate", Messages.Last())
+                        Assert.True(Form.IsDisposed)
+                    End Sub)
+    End Sub
+
+    <Fact>
     Sub NoControllerEndsTheStartWithThePortClosed()
         UseSettings()
         StartController(Present:=False)
