@@ -72,20 +72,20 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_Move(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.LocationChanged
-        REG_WriteKey("PelraZo\BeamDiam", "XGuiPos", Me.Location.X)
-        REG_WriteKey("PelraZo\BeamDiam", "YGuiPos", Me.Location.Y)
+        REG_WriteKey(BeamDiamDirName, "XGuiPos", Me.Location.X)
+        REG_WriteKey(BeamDiamDirName, "YGuiPos", Me.Location.Y)
     End Sub
 
     Private Sub CheckGUIPosition()
         ' Make sure that the app GUI stays visible on the screen
-        If REG_GetValue("PelraZo\BeamDiam", "XGuiPos") = "-32000" Then
-            REG_WriteKey("PelraZo\BeamDiam", "XGuiPos", "0")
-            REG_WriteKey("PelraZo\BeamDiam", "YGuiPos", "0")
+        If REG_GetValue(BeamDiamDirName, "XGuiPos") = "-32000" Then
+            REG_WriteKey(BeamDiamDirName, "XGuiPos", "0")
+            REG_WriteKey(BeamDiamDirName, "YGuiPos", "0")
             MsgBox("BeamDiam position was not stored properly. It was reset to default", MsgBoxStyle.Information, AppTitle)
         End If
         ' The registry strings are converted to integers implicitly, so a non-numeric stored value
         ' throws here.
-        Me.Location = New System.Drawing.Point(REG_GetValue("PelraZo\BeamDiam", "XGuiPos"), REG_GetValue("PelraZo\BeamDiam", "YGuiPos"))
+        Me.Location = New System.Drawing.Point(REG_GetValue(BeamDiamDirName, "XGuiPos"), REG_GetValue(BeamDiamDirName, "YGuiPos"))
     End Sub
 
     ''' <summary>
@@ -393,7 +393,7 @@ Public Class Form1
         ' A start that ended before the port opened has moved nothing: no position to store and no
         ' port to close.
         If Not SerialPort.IsOpen Then Exit Sub
-        If REG_GetValue("PelraZo\BeamDiam", "StoreLastPosition").ToUpper = "TRUE" Then
+        If REG_GetValue(BeamDiamDirName, "StoreLastPosition").ToUpper = "TRUE" Then
             ' The servo angle becomes StartServoValue on the next start, where initServo mirrors
             ' it again for the slider.
             REG_WriteKey(BeamDiamDirName, "StartServoValue", If(InvertRotationDirection.ToUpper = "TRUE", 180 - TargetPosition, TargetPosition))
