@@ -230,7 +230,7 @@ Public Class Form1
         GoToPositionAndUpdateInfo(TargetPosition)
     End Sub
 
-    Private Sub TrackBar1_Scroll_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.Scroll
+    Private Sub TrackBar1_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.Scroll
         Try
             TargetPosition = TrackBar1.Value
             GoToPositionAndUpdateInfo(TargetPosition)

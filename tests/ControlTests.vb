@@ -37,7 +37,7 @@ Public Class ControlTests
                         Dim Form = Start()
                         NextCommand()
                         Form.TrackBar1.Value = 42
-                        Invoke(Form, "TrackBar1_Scroll_1", Form.TrackBar1, EventArgs.Empty)
+                        Invoke(Form, "TrackBar1_Scroll", Form.TrackBar1, EventArgs.Empty)
                         Assert.Equal("42s", NextCommand())
                         Assert.Equal("42°", Form.TextBox2.Text)
                         Form.Close()

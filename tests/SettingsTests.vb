@@ -56,7 +56,7 @@ Public Class SettingsTests
                         Assert.Equal("60s", NextCommand())
                         For Each Expected In {(160, "20s"), (155, "25s")}
                             Form.TrackBar1.Value = Expected.Item1
-                            Invoke(Form, "TrackBar1_Scroll_1", Form.TrackBar1, EventArgs.Empty)
+                            Invoke(Form, "TrackBar1_Scroll", Form.TrackBar1, EventArgs.Empty)
                             Assert.Equal(Expected.Item2, NextCommand())
                         Next
                         Form.Close()
